@@ -128,7 +128,6 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
     End Sub
 
     Private Sub SetLangaugeDataTable()
-        Dim strLangColumnName As String
         Dim iCurrFormID As Integer
         Dim strURL As String
         Dim strCurrLang As String
