@@ -35,7 +35,7 @@ CONF
 nginx -c /tmp/backoffice-nginx.conf
 fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 &
 trap 'kill $! 2>/dev/null; nginx -s stop -c /tmp/backoffice-nginx.conf' EXIT
-for i in $(seq 60); do curl -sf -o /dev/null http://127.0.0.1:8080/SignIn.axd?role=1 && break; sleep 1; done
+for i in $(seq 60); do curl -sf -o /dev/null http://127.0.0.1:8080/LinkOtherSystemReports/Report_VD_LogReport.aspx && break; sleep 1; done
 if [ "$1" = test ]; then
   dotnet test tests/Tests.vbproj
 else

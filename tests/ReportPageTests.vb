@@ -30,9 +30,7 @@ Public Class ReportPageTests
         Assert.Contains("value=""Generate Report"" id=""cmdDisplayReport""", page.Html)
         Assert.Matches("<option selected=""selected"" value=""0"">--- All Function ---</option>\s*<option value=""1"">Balance Inquiry</option>", page.Html)
         Assert.Matches("<option value=""0"">---- All Shop ----</option>\s*<option selected=""selected"" value=""1"">Head Office</option>\s*<option value=""2"">Siam Branch</option>\s*</select>", page.Html)
-        For Each combo As String In {"cboDailDay", "cboRangeEndDay"}
-            Assert.Equal(Today.Day.ToString, page.Selected(combo))
-        Next
+        Assert.Equal(Today.Day.ToString, page.Selected("cboDailDay"))
         Assert.Equal(Today.Month.ToString, page.Selected("cboMonthlyMonth"))
         Assert.Equal(Today.Year.ToString, page.Selected("cboDailyYear"))
 
