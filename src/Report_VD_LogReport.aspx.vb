@@ -23,7 +23,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
     Protected WithEvents lblHeader As System.Web.UI.WebControls.Label
     Protected WithEvents cboShop As System.Web.UI.WebControls.DropDownList
     Protected WithEvents optDaily As System.Web.UI.WebControls.RadioButton
-    Protected WithEvents cboDailDay As System.Web.UI.WebControls.DropDownList
+    Protected WithEvents cboDailyDay As System.Web.UI.WebControls.DropDownList
     Protected WithEvents cboDailyMonth As System.Web.UI.WebControls.DropDownList
     Protected WithEvents cboDailyYear As System.Web.UI.WebControls.DropDownList
     Protected WithEvents cboFunctionType As System.Web.UI.WebControls.DropDownList
@@ -85,7 +85,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
                 displayInvc = New System.Globalization.CultureInfo(strCultureString)
                 invc = System.Globalization.CultureInfo.InvariantCulture
                 dtLangDefault = getProp.GetLangData(999, 2, -1, Request)
-                SetLangaugeDataTable()
+                SetLanguageDataTable()
 
                 If Not Page.IsPostBack Then
                     SetTextInLabel()
@@ -111,7 +111,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
     End Sub
 
     Private Sub InitialDateCombo()
-        SetDisplayDayCombo(cboDailDay, dtLangDefault, langID, strCultureString)
+        SetDisplayDayCombo(cboDailyDay, dtLangDefault, langID, strCultureString)
         SetDisplayMonthCombo(cboDailyMonth, dtLangDefault, langID, strCultureString)
         SetDisplayYearCombo(cboDailyYear, dtLangDefault, langID, strCultureString)
 
@@ -127,7 +127,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
         SetDisplayYearCombo(cboRangeEndYear, dtLangDefault, langID, strCultureString)
     End Sub
 
-    Private Sub SetLangaugeDataTable()
+    Private Sub SetLanguageDataTable()
         Dim iCurrFormID As Integer
         Dim strURL As String
         Dim strCurrLang As String
@@ -155,7 +155,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
     Private Sub LoadFunctionTypeAndShopIntoCombo()
         Dim dtFunctionType As DataTable = ListValueDesignFunctionTypeForReport(objDB, objCnn)
         Dim list As ListItem
-        Dim IntTmp As Integer
+        Dim intTmp As Integer
 
         cboFunctionType.Items.Clear()
         list = New ListItem
@@ -239,9 +239,9 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
             Try
                 ' An impossible date such as 31 February throws here and is reported as "Invalid
                 ' Select Date".
-                dtFromDateSearch = New Date(CInt(cboDailyYear.SelectedValue), CInt(cboDailyMonth.SelectedValue), CInt(cboDailDay.SelectedValue))
+                dtFromDateSearch = New Date(CInt(cboDailyYear.SelectedValue), CInt(cboDailyMonth.SelectedValue), CInt(cboDailyDay.SelectedValue))
             Catch ex As Exception
-                cboDailDay.Focus()
+                cboDailyDay.Focus()
                 errorMsg.InnerHtml = "Invalid Select Date"
                 Exit Sub
             End Try
@@ -353,7 +353,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
     End Sub
 
     Protected Sub cmdExportData_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdExportData.Click
-        Dim strExoprtFile As String
+        Dim strStyleSheetFile As String
         Dim strFileName As String
         ' The invariant culture keeps the file-name stamp in digits and the Gregorian calendar
         ' whatever the display language.
@@ -362,11 +362,11 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
         ' Both sides are upper-cased because Replace is case-sensitive. For example,
         ' C:\SITE\LINKOTHERSYSTEMREPORTS becomes C:\SITE\, and the stylesheet is read from
         ' C:\SITE\StyleSheet\admin.css.
-        strExoprtFile = Replace(UCase(Path.GetDirectoryName(Request.ServerVariables("PATH_TRANSLATED"))), UCase("LinkOtherSystemReports"), "") & "StyleSheet\admin.css"
+        strStyleSheetFile = Replace(UCase(Path.GetDirectoryName(Request.ServerVariables("PATH_TRANSLATED"))), UCase("LinkOtherSystemReports"), "") & "StyleSheet\admin.css"
 
         Dim strCharSet As String
         strCharSet = GetExportCharSetWhenExportToExcel()
-        Util.ExportData(Session("ReportResult"), strFileName, strExoprtFile, strCharSet, -1)
+        Util.ExportData(Session("ReportResult"), strFileName, strStyleSheetFile, strCharSet, -1)
     End Sub
 
 End Class

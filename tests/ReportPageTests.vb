@@ -30,7 +30,7 @@ Public Class ReportPageTests
         Assert.Contains("value=""Generate Report"" id=""cmdDisplayReport""", page.Html)
         Assert.Matches("<option selected=""selected"" value=""0"">--- All Function ---</option>\s*<option value=""1"">Balance Inquiry</option>", page.Html)
         Assert.Matches("<option value=""0"">---- All Shop ----</option>\s*<option selected=""selected"" value=""1"">Head Office</option>\s*<option value=""2"">Siam Branch</option>\s*</select>", page.Html)
-        Assert.Equal(Today.Day.ToString, page.Selected("cboDailDay"))
+        Assert.Equal(Today.Day.ToString, page.Selected("cboDailyDay"))
         Assert.Equal(Today.Month.ToString, page.Selected("cboMonthlyMonth"))
         Assert.Equal(Today.Year.ToString, page.Selected("cboDailyYear"))
 
@@ -43,7 +43,7 @@ Public Class ReportPageTests
     <Fact>
     Public Sub DailyReportShowsTheDayOfAllShopsAndFunctionsThatTheRoleMayAccess()
         Dim page As New Browser("role=1")
-        Dim rows As List(Of String) = page.Report("", Daily, "cboShop=0", "cboDailDay=5", "cboDailyMonth=3", "cboDailyYear=2026")
+        Dim rows As List(Of String) = page.Report("", Daily, "cboShop=0", "cboDailyDay=5", "cboDailyMonth=3", "cboDailyYear=2026")
         Assert.Equal({"05 March 2026 10:00:00|Head Office|Top Up|T-1|OK"}, rows)
         Assert.Contains("<div id=""HeaderResult"">Report Value Design Log of All Shop (05 March 2026)</div>", page.Html)
         Assert.Contains("<div id=""CreateReportDate"">Report created on " & Now.ToString("dd MMMM yyyy"), page.Html)
@@ -67,16 +67,16 @@ Public Class ReportPageTests
         Assert.Equal(2, page.Report(dates & "&shopId=1, 2", Daily, "cboShop=2").Count)
         Assert.Empty(page.Report(dates & "&shopId=1;x", Daily))
         Assert.Empty(page.Report(dates & "&shopId=3", Daily))
-        Assert.Equal({"T-2"}, page.Report("", Daily, "cboShop=0", "cboDailDay=3", "cboDailyMonth=3", "cboDailyYear=2026", "cboFunctionType=3").Select(Function(row) row.Split("|"c)(3)))
+        Assert.Equal({"T-2"}, page.Report("", Daily, "cboShop=0", "cboDailyDay=3", "cboDailyMonth=3", "cboDailyYear=2026", "cboFunctionType=3").Select(Function(row) row.Split("|"c)(3)))
         Assert.Contains("&lt;b&gt;Declined", page.Html)
-        Assert.Empty(page.Report("", Daily, "cboShop=1", "cboDailDay=3", "cboDailyMonth=3", "cboDailyYear=2026", "cboFunctionType=0"))
+        Assert.Empty(page.Report("", Daily, "cboShop=1", "cboDailyDay=3", "cboDailyMonth=3", "cboDailyYear=2026", "cboFunctionType=0"))
         Assert.Equal(2, page.Report("?fromDate=2026-02-01&toDate=2026-03-02", Daily, "cboShop=0", "txtSearchCardNo= T-3 ").Count)
     End Sub
 
     <Fact>
     Public Sub ImpossibleDateBuildsNoReport()
         Dim page As New Browser("role=1")
-        Assert.Empty(page.Report("", Daily, "cboDailDay=31", "cboDailyMonth=2", "cboDailyYear=2026"))
+        Assert.Empty(page.Report("", Daily, "cboDailyDay=31", "cboDailyMonth=2", "cboDailyYear=2026"))
         Assert.Contains("<div id=""errorMsg"">Invalid Select Date</div>", page.Html)
         Assert.Contains("<div id=""HeaderResult""></div>", page.Html)
     End Sub
@@ -87,7 +87,7 @@ Public Class ReportPageTests
         beforeReport.Post("", Daily, "__EVENTTARGET=cmdExportData")
         Assert.Contains("<body></body>", beforeReport.Html)
         Dim page As New Browser("role=1")
-        Dim shown As List(Of String) = page.Report("", Daily, "cboShop=0", "cboDailDay=5", "cboDailyMonth=3", "cboDailyYear=2026")
+        Dim shown As List(Of String) = page.Report("", Daily, "cboShop=0", "cboDailyDay=5", "cboDailyMonth=3", "cboDailyYear=2026")
         Dim header As String = Regex.Match(page.Html, "<div id=""HeaderResult"">(.*?)</div>").Groups(1).Value
         Dim response As HttpResponseMessage = page.Post("", Daily, "__EVENTTARGET=cmdExportData")
         Assert.Matches("^attachment; filename=ValueDesign_Log\d{8}_\d{6}\.xls$", response.Content.Headers.ContentDisposition.ToString)

@@ -9,7 +9,7 @@
 <tr><td>Shop</td><td><asp:DropDownList ID="cboShop" runat="server" /></td></tr>
 <tr><td>Function</td><td><asp:DropDownList ID="cboFunctionType" runat="server" /></td></tr>
 <tr><td><asp:RadioButton ID="optDaily" runat="server" GroupName="optReport" Text="Daily" Checked="true" /></td>
-<td><asp:DropDownList ID="cboDailDay" runat="server" /><asp:DropDownList ID="cboDailyMonth" runat="server" /><asp:DropDownList ID="cboDailyYear" runat="server" /></td></tr>
+<td><asp:DropDownList ID="cboDailyDay" runat="server" /><asp:DropDownList ID="cboDailyMonth" runat="server" /><asp:DropDownList ID="cboDailyYear" runat="server" /></td></tr>
 <tr><td><asp:RadioButton ID="optMonthly" runat="server" GroupName="optReport" Text="Monthly" /></td>
 <td><asp:DropDownList ID="cboMonthlyMonth" runat="server" /><asp:DropDownList ID="cboMonthlyYear" runat="server" /></td></tr>
 <tr><td><asp:RadioButton ID="optDateRange" runat="server" GroupName="optReport" Text="Date Range" /></td>
