@@ -52,7 +52,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
     Dim objDB As New POSMySQL.POSControl.CDBUtil
     Dim objCnn As New MySqlConnection
     Dim invc As CultureInfo
-    Dim displayInvc As CultureInfo
+    Dim displayCulture As CultureInfo
     Dim strCultureString As String
     Dim langID As Integer
     Dim getProp As New BackOfficeClass.Configuration.CPreferences
@@ -80,9 +80,9 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
                 objCnn = objDB.EstablishConnection
                 langID = CInt(Session("LangID"))
                 strCultureString = GetCultureStringFromLanguage(objDB, objCnn, langID)
-                ' displayInvc formats every date the user sees; invc (invariant) is kept for the
+                ' displayCulture formats every date the user sees; invc (invariant) is kept for the
                 ' export file name.
-                displayInvc = New System.Globalization.CultureInfo(strCultureString)
+                displayCulture = New System.Globalization.CultureInfo(strCultureString)
                 invc = System.Globalization.CultureInfo.InvariantCulture
                 dtLangDefault = getProp.GetLangData(999, 2, -1, Request)
                 SetLanguageDataTable()
@@ -225,15 +225,15 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
         Dim dtFromDateSearch, dtToDateSearch As Date
         Dim intTmp As Integer
         Dim ProductLevelID As String
-        Dim strDepartmentId As String
-        Dim strMediaLib As String
+        Dim strFunctionTypeIDs As String
+        Dim strLangPath As String
 
         ' Dates in the query string override whichever radio option is checked.
         If Not (Request.QueryString("fromDate") Is Nothing) And Not (Request.QueryString("todate") Is Nothing) Then
 
             dtFromDateSearch = Request.QueryString("fromdate")
             dtToDateSearch = Request.QueryString("toDate")
-            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("dd MMMM yyyy", displayInvc) & "-" & dtToDateSearch.ToString("dd MMMM yyyy", displayInvc) & ")"
+            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("dd MMMM yyyy", displayCulture) & "-" & dtToDateSearch.ToString("dd MMMM yyyy", displayCulture) & ")"
 
         ElseIf optDaily.Checked = True Then
             Try
@@ -245,7 +245,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
                 errorMsg.InnerHtml = "Invalid Select Date"
                 Exit Sub
             End Try
-            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("dd MMMM yyyy", displayInvc) & ")"
+            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("dd MMMM yyyy", displayCulture) & ")"
             ' The upper bound is exclusive: a daily report for 5 March queries from 5 March 00:00
             ' up to 6 March 00:00.
             dtToDateSearch = dtFromDateSearch.AddDays(1)
@@ -261,7 +261,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
             ' A monthly report for February runs from 1 February up to, but not including, 1
             ' March.
             dtToDateSearch = dtFromDateSearch.AddMonths(1)
-            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("MMMM yyyy", displayInvc) & ")"
+            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("MMMM yyyy", displayCulture) & ")"
         Else
             Try
                 dtFromDateSearch = New Date(cboRangeStartYear.SelectedValue, cboRangeStartMonth.SelectedValue, cboRangeStartDay.SelectedValue)
@@ -280,7 +280,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
 
             ' The header shows the end day the user chose; only after that is the bound moved one
             ' day on. For example, 1–3 March queries up to 4 March 00:00.
-            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("dd MMMM yyyy", displayInvc) & "-" & dtToDateSearch.ToString("dd MMMM yyyy", displayInvc) & ")"
+            reportHeader = reportHeader & "(" & dtFromDateSearch.ToString("dd MMMM yyyy", displayCulture) & "-" & dtToDateSearch.ToString("dd MMMM yyyy", displayCulture) & ")"
 
             dtToDateSearch = dtToDateSearch.AddDays(1)
         End If
@@ -310,38 +310,38 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
             ProductLevelID = cboShop.SelectedValue
         End If
 
-        '----- department id ----
+        '----- function type id ----
         If cboFunctionType.SelectedValue = 0 Then
             ' Same expansion for function types. If there are none besides "All Function", "-1" is
             ' sent.
-            strDepartmentId = ""
+            strFunctionTypeIDs = ""
             For intTmp = 1 To cboFunctionType.Items.Count - 1
-                strDepartmentId = strDepartmentId & cboFunctionType.Items(intTmp).Value & ", "
+                strFunctionTypeIDs = strFunctionTypeIDs & cboFunctionType.Items(intTmp).Value & ", "
             Next
-            If strDepartmentId = "" Then
-                strDepartmentId = "-1"
+            If strFunctionTypeIDs = "" Then
+                strFunctionTypeIDs = "-1"
             Else
-                strDepartmentId = Mid(strDepartmentId, 1, Len(strDepartmentId) - 2)
+                strFunctionTypeIDs = Mid(strFunctionTypeIDs, 1, Len(strFunctionTypeIDs) - 2)
             End If
         Else
-            strDepartmentId = cboFunctionType.SelectedValue
+            strFunctionTypeIDs = cboFunctionType.SelectedValue
         End If
 
         '------ create result header ----
         HeaderResult.InnerHtml = reportHeader
         Dim objLogReport As New POSBackOfficeReport.BackOfficeReport
-        strMediaLib = Util.GetLangPath(Request.PhysicalApplicationPath)
+        strLangPath = Util.GetLangPath(Request.PhysicalApplicationPath)
 
         ' The report comes back as HTML and is placed straight into the page. The card number
         ' filter is trimmed first.
         ResultData.InnerHtml = objLogReport.ValueDesign_LogReport(objCnn, GrayBGColor, AdminBGColor, CInt(Session("LangID")), dtFromDateSearch, dtToDateSearch, _
-                    ProductLevelID, strDepartmentId, Trim(txtSearchCardNo.Text), strMediaLib, Session("StaffRole"))
+                    ProductLevelID, strFunctionTypeIDs, Trim(txtSearchCardNo.Text), strLangPath, Session("StaffRole"))
 
         strDate = "lang" & Session("LangID").ToString
         dtServerDate = GetServerCurrentDateTime(objDB, objCnn)
         ' Row 2 of the default language table holds the caption for the creation time, in column
         ' "lang" plus the language ID.
-        CreateReportDate.InnerHtml = dtLangDefault.Rows(2).Item(strDate) & " " & dtServerDate.ToString(FormatObject.FullDateTimeFormat, displayInvc)
+        CreateReportDate.InnerHtml = dtLangDefault.Rows(2).Item(strDate) & " " & dtServerDate.ToString(FormatObject.FullDateTimeFormat, displayCulture)
 
         ' The export writes this exact wrapper, so the header, creation time and data appear in
         ' the file as on screen.

@@ -10,7 +10,7 @@ Namespace POSBackOfficeReport
         ''' access and the listed function types, and of one card when strCardNo is given, as an HTML table.</summary>
         Public Function ValueDesign_LogReport(ByVal objCnn As MySqlConnection, ByVal grayBGColor As String, ByVal adminBGColor As String, ByVal langID As Integer,
                 ByVal dtFrom As Date, ByVal dtTo As Date, ByVal strShopIDs As String, ByVal strFunctionTypes As String, ByVal strCardNo As String,
-                ByVal strMediaLib As String, ByVal staffRole As Object) As String
+                ByVal strLangPath As String, ByVal staffRole As Object) As String
             Dim objDB As New POSMySQL.POSControl.CDBUtil
             Dim values As New List(Of Object) From {dtFrom, dtTo, staffRole, strCardNo}
             Dim strSQL As String = "SELECT l.LogTime, p.ProductLevelName, f.Description, l.CardNo, l.Response FROM ValueDesignLog l" &
@@ -21,7 +21,7 @@ Namespace POSBackOfficeReport
                 " ORDER BY l.LogTime, l.LogID"
             Dim dt As DataTable = objDB.List(strSQL, objCnn, values.ToArray)
             Dim culture As New CultureInfo(POSDBSQLFront.GetCultureStringFromLanguage(objDB, objCnn, langID))
-            Dim dtLang As DataTable = BackOfficeSettingSQL.GetLanguageDataTable(strMediaLib, "Language01.xml", 204, 1)
+            Dim dtLang As DataTable = BackOfficeSettingSQL.GetLanguageDataTable(strLangPath, "Language01.xml", 204, 1)
             Dim html As New System.Text.StringBuilder("<table width=""100%"" border=""1"" cellspacing=""0""><tr bgcolor=""" & adminBGColor & """>")
             For i As Integer = 5 To 9
                 html.Append("<th>" & BackOfficeSettingSQL.GetLanguageText(dtLang, i, "lang" & langID, "") & "</th>")
