@@ -221,7 +221,6 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
         End If
 
         Dim dtServerDate As Date
-        Dim strDate As String
         Dim dtFromDateSearch, dtToDateSearch As Date
         Dim intTmp As Integer
         Dim ProductLevelID As String
@@ -239,7 +238,7 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
             Try
                 ' An impossible date such as 31 February throws here and is reported as "Invalid
                 ' Select Date".
-                dtFromDateSearch = New Date(CInt(cboDailyYear.SelectedValue), CInt(cboDailyMonth.SelectedValue), CInt(cboDailyDay.SelectedValue))
+                dtFromDateSearch = New Date(cboDailyYear.SelectedValue, cboDailyMonth.SelectedValue, cboDailyDay.SelectedValue)
             Catch ex As Exception
                 cboDailyDay.Focus()
                 errorMsg.InnerHtml = "Invalid Select Date"
@@ -334,14 +333,13 @@ Public Class LinkOtherSystemReports_Report_VD_LogReport
 
         ' The report comes back as HTML and is placed straight into the page. The card number
         ' filter is trimmed first.
-        ResultData.InnerHtml = objLogReport.ValueDesign_LogReport(objCnn, GrayBGColor, AdminBGColor, CInt(Session("LangID")), dtFromDateSearch, dtToDateSearch, _
+        ResultData.InnerHtml = objLogReport.ValueDesign_LogReport(objCnn, GrayBGColor, AdminBGColor, langID, dtFromDateSearch, dtToDateSearch, _
                     ProductLevelID, strFunctionTypeIDs, Trim(txtSearchCardNo.Text), strLangPath, Session("StaffRole"))
 
-        strDate = "lang" & Session("LangID").ToString
         dtServerDate = GetServerCurrentDateTime(objDB, objCnn)
         ' Row 2 of the default language table holds the caption for the creation time, in column
         ' "lang" plus the language ID.
-        CreateReportDate.InnerHtml = dtLangDefault.Rows(2).Item(strDate) & " " & dtServerDate.ToString(FormatObject.FullDateTimeFormat, displayCulture)
+        CreateReportDate.InnerHtml = dtLangDefault.Rows(2).Item(strLangColumnName) & " " & dtServerDate.ToString(FormatObject.FullDateTimeFormat, displayCulture)
 
         ' The export writes this exact wrapper, so the header, creation time and data appear in
         ' the file as on screen.
