@@ -4,7 +4,6 @@
 # bash run.sh test: the same, then runs the tests in tests/ against the served site and stops it.
 set -e
 cd "$(dirname "$0")"
-export MONO_IOMAP=all
 for cmd in mono fastcgi-mono-server4 nginx mariadbd curl; do
   command -v $cmd >/dev/null || need=1
 done
