@@ -22,12 +22,13 @@ Namespace POSBackOfficeReport
             Dim dt As DataTable = objDB.List(strSQL, objCnn, values.ToArray)
             Dim culture As New CultureInfo(POSDBSQLFront.GetCultureStringFromLanguage(objDB, objCnn, langID))
             Dim dtLang As DataTable = BackOfficeSettingSQL.GetLanguageDataTable(strLangPath, "Language01.xml", 204, 1)
+            Dim strDateTimeFormat As String = New FormatClass().FullDateTimeFormat
             Dim html As New System.Text.StringBuilder("<table width=""100%"" border=""1"" cellspacing=""0""><tr bgcolor=""" & adminBGColor & """>")
             For i As Integer = 5 To 9
                 html.Append("<th>" & BackOfficeSettingSQL.GetLanguageText(dtLang, i, "lang" & langID, "") & "</th>")
             Next
             For Each row As DataRow In dt.Rows
-                html.Append("</tr><tr bgcolor=""" & grayBGColor & """><td>" & CDate(row("LogTime")).ToString(New FormatClass().FullDateTimeFormat, culture) & "</td>")
+                html.Append("</tr><tr bgcolor=""" & grayBGColor & """><td>" & CDate(row("LogTime")).ToString(strDateTimeFormat, culture) & "</td>")
                 For i As Integer = 1 To 4
                     html.Append("<td>" & HttpUtility.HtmlEncode(row(i).ToString) & "</td>")
                 Next
